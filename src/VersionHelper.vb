@@ -1,0 +1,10 @@
+Module VersionHelper
+    ''' <summary>
+    ''' Returns Nothing if the file has no version resource; a missing file throws.
+    ''' </summary>
+    Function GetCC3Version(ByVal cc3Path As String) As String
+        Dim ccinfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(cc3Path)
+        Dim ccver As String = ccinfo.FileVersion
+        Return ccver
+    End Function
+End Module
