@@ -68,6 +68,8 @@ Public Class MainForm
         ' Patching only runs when unins000.exe is absent, so uninstPathToUse is always
         ' uninstal.exe at this point.
         PatchModule.DoPatch(folder, cc3Path, uninstPathToUse)
+        ' An abort in DoPatch closes the form; the update ends there.
+        If IsDisposed Then Return
     Else
         AddStatus("GOG release detected — skipping patching and compatibility steps.")
         LogHelper.Write("GOG release detected. PatchModule skipped.")
@@ -206,6 +208,13 @@ Public Class MainForm
         readmeForm.Controls.Add(txtReadme)
         readmeForm.ActiveControl = Nothing
         readmeForm.ShowDialog()
+    End Sub
+
+    ' Mono ignores Close on a disabled form, and btnBegin_Click disables it while the update runs;
+    ' enabling it first lets a refusal or an abort close the window there as on Windows.
+    Public Shadows Sub Close()
+        Me.Enabled = True
+        MyBase.Close()
     End Sub
 
     Sub AddStatus(message As String)
