@@ -41,7 +41,7 @@ Public Class UpdaterTests
         Environment.CurrentDirectory = startDirectory
         Directory.Delete(game, True)
         Using key = Registry.CurrentUser.OpenSubKey(LayersKey, True)
-            For Each name In key?.GetValueNames().Where(Function(n) n.StartsWith(game))
+            For Each name In If(key?.GetValueNames(), {}).Where(Function(n) n.StartsWith(game))
                 key.DeleteValue(name)
             Next
         End Using
