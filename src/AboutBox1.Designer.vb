@@ -2,9 +2,6 @@
 Partial Class AboutBox1
     Inherits System.Windows.Forms.Form
 
-    'Required by the Windows Form Designer
-    Private components As System.ComponentModel.IContainer
-
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         LabelTitle = New Label()
