@@ -160,7 +160,7 @@ Public Class MainForm
 
         ' 2. Build the summary message
         Dim summary As New System.Text.StringBuilder()
-        summary.AppendLine("The update completed successfully.")
+        summary.AppendLine(If(summaryLines.Any(Function(line) line.EndsWith("failed.")), "The update completed with errors.", "The update completed successfully."))
         summary.AppendLine()
 
         For Each line In summaryLines
@@ -231,7 +231,14 @@ Public Class MainForm
         AddStatus("Starting update...")
         LogHelper.Write("Updater launched.")
 
-        DoUpdate()
+        ' A step that throws, such as writing into a write-protected game folder, is reported and
+        ' the form is enabled again.
+        Try
+            DoUpdate()
+        Catch ex As Exception
+            MessageBox.Show("The update could not be completed: " & ex.Message)
+            LogHelper.Write("Update failed: " & ex.Message)
+        End Try
 
         Me.Enabled = True
     End Sub

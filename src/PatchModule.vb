@@ -55,9 +55,9 @@ Module PatchModule
             MainForm.AddStatus("Backing up CC3.exe > CC3.exe.bak")
 
             Try
-                ' Overwrite is on, so a rerun replaces any earlier backup with the current
-                ' CC3.exe, which may already be patched.
-                File.Copy(cc3Path, backupPath, True)
+                ' An earlier backup is kept, so a rerun never replaces the original CC3.exe with an
+                ' already patched one.
+                If Not File.Exists(backupPath) Then File.Copy(cc3Path, backupPath)
                 MainForm.AddStatus("Backup created: CC3.exe.bak")
                 LogHelper.Write("Backup created: CC3.exe.bak")
             Catch ex As Exception
@@ -75,14 +75,16 @@ Module PatchModule
             LogHelper.Write("Running official Microsoft patch...")
 
             Try
-                Dim p As New Process()
-                p.StartInfo.FileName = patchExe
-                p.StartInfo.WorkingDirectory = folder
+                Using p As New Process()
+                    p.StartInfo.FileName = patchExe
+                    p.StartInfo.WorkingDirectory = folder
 
-                ' Start and WaitForExit block until the patch exits, and the exit code is never
-                ' read, so any exit counts as completion.
-                p.Start()
-                p.WaitForExit()
+                    ' Start and WaitForExit block until the patch exits; an exit code other than 0
+                    ' counts as a failed patch.
+                    p.Start()
+                    p.WaitForExit()
+                    If p.ExitCode <> 0 Then Throw New Exception("cc30b.exe exited with code " & p.ExitCode & ".")
+                End Using
 
                 MainForm.AddStatus("Official patch completed successfully.")
                 LogHelper.Write("Official patch completed successfully.")

@@ -271,6 +271,20 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
+    Public Sub WriteFailure_IsReported_AndTheWindowStaysOpen()
+        MakeGame("CC3.exe", "unins000.exe")
+        ' A folder in the readme's place makes writing it fail, as in a write-protected folder.
+        Directory.CreateDirectory(Path.Combine(game, "CC3Updater_Readme.txt"))
+
+        Dim run = BeginUpdate(DialogResult.Yes, DialogResult.No)
+
+        Assert.False(run.Closed)
+        Assert.Equal({"Install DirectDraw Wrapper?", ""}, shown)
+        Assert.Contains("Update failed: ", NewLog())
+        Assert.DoesNotContain("Update completed.", run.Status)
+    End Sub
+
+    <Fact>
     Public Sub PatchAndWrapperDeclined_AreSkipped_TheRestStillRuns()
         MakeGame("CC3.exe", "uninstal.exe")
 
