@@ -127,8 +127,7 @@ Public Class MainForm
    
 
     Public Sub DeployDdrawLicense(targetFolder As String)
-        Dim gameFolder As String = targetFolder
-        Dim destPath As String = Path.Combine(gameFolder, "DDRAW MIT License.txt")
+        Dim destPath As String = Path.Combine(targetFolder, "DDRAW MIT License.txt")
 
         ' The resource name is the root namespace plus the file name. If the file is renamed, this
         ' returns Nothing and CopyTo throws.

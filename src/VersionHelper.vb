@@ -4,7 +4,6 @@ Module VersionHelper
     ''' </summary>
     Function GetCC3Version(ByVal cc3Path As String) As String
         Dim ccinfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(cc3Path)
-        Dim ccver As String = ccinfo.FileVersion
-        Return ccver
+        Return ccinfo.FileVersion
     End Function
 End Module
